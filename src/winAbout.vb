@@ -9,7 +9,7 @@ Public Class winAbout
 
     Private Sub hlink_RequestNavigate(ByVal sender As Object, ByVal e As System.Windows.Navigation.RequestNavigateEventArgs) Handles hlink.RequestNavigate
         Try
-            Diagnostics.Process.Start(New ProcessStartInfo(e.Uri.AbsoluteUri))
+            System.Diagnostics.Process.Start(New ProcessStartInfo(e.Uri.AbsoluteUri))
             ' Handled is set only when the process starts; on failure the error is shown instead.
             e.Handled = True
 
