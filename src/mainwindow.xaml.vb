@@ -411,11 +411,11 @@ Public Class MainWindow
 
   Private Sub cmnuClearGroupRoles_Click(sender As Object, e As RoutedEventArgs) Handles cmnuClearGroupRoles.Click
     Try
-      ' Starts at the row after the selected group divider and clears roles up to the next item
-      ' whose Type is not None. The Count-2 bound leaves the last row untouched.
-      For i As Integer = lstCast.SelectedIndex + 1 To lstCast.Items.Count - 2
+      ' Starts at the row after the selected group divider and clears roles up to the next
+      ' divider or the end of the list.
+      For i As Integer = lstCast.SelectedIndex + 1 To lstCast.Items.Count - 1
         Dim CastMember As clsCast = DirectCast(lstCast.Items(i), clsCast)
-        If CastMember.Type <> clsCommon.eItemType.None Then
+        If CastMember.Type <> clsCommon.eItemType.Person Then
           Exit For
         Else
           CastMember.Role = String.Empty
