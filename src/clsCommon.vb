@@ -42,7 +42,7 @@ Public Class clsCommon
     ''' </summary>
     Public Shared Function GetBYs(Name As String) As List(Of String)
         Try
-            If ByList IsNot Nothing AndAlso Name IsNot Nothing AndAlso ByList.ContainsKey(Name) Then
+            If ByList IsNot Nothing AndAlso ByList.ContainsKey(Name) Then
                 Return ByList(Name)
             End If
         Catch ex As Exception
