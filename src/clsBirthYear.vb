@@ -23,6 +23,7 @@ Public Class clsBirthYear
                 If sRecord.EndsWith(")<br>") Then ExtractName(sRecord)
                 sRecord = strReader.ReadLine
             End While
+            HttpWebResponse.Close()
             Return m_ByList
         Catch ex As Exception
             clsError.ShowError(ex)

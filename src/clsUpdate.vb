@@ -75,6 +75,7 @@ Public Class clsUpdate
                     result = True
                 End If
             End While
+            reader.Close()
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

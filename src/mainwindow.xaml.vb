@@ -178,7 +178,8 @@ Public Class MainWindow
         For Each crew As clsCrew In lstCrew.SelectedItems
           indexes.Add(m_CrewCollection.IndexOf(crew))
         Next
-        ' Walked from the last gathered index back to the first.
+        ' Sorted, as selection order is click order, then walked from the last index back to the first.
+        indexes.Sort()
         For i As Integer = indexes.Count - 1 To 0 Step -1
           Dim index As Integer = indexes(i)
           ' Stops at the first index already on the last row (Count-1); any remaining selected
@@ -233,7 +234,8 @@ Public Class MainWindow
         For Each crew As clsCrew In lstCrew.SelectedItems
           indexes.Add(m_CrewCollection.IndexOf(crew))
         Next
-        ' Process selected
+        ' Process selected, from the top row down
+        indexes.Sort()
         For Each index As Integer In indexes
           ' Stops at the first selected member that is already at the top (0) or not found (-1);
           ' members collected after it stay where they are.
@@ -921,6 +923,7 @@ Public Class MainWindow
       ' Same rule as in InsertAllCast, with the roles swapped.
       If txtTitle.Text <> String.Empty AndAlso txtTitle.Text <> Title AndAlso Not My.Computer.Keyboard.ShiftKeyDown Then
         m_CastCollection.Clear()
+        NumPuppeteers = 0
       End If
       txtTitle.Text = Title
 
@@ -991,6 +994,7 @@ Public Class MainWindow
           Dim NewCast As New clsCast(NewDivider.Caption, NewDivider.DividerType)
           NewCast.IsDivider = True
           NewCast.IsChecked = True
+          AddHandler NewCast.CheckedChanged, AddressOf HandleCheckedCast
           Dim index As Integer = lstCast.SelectedIndex
           m_CastCollection.RemoveAt(index)
           m_CastCollection.Insert(index, NewCast)
@@ -1053,6 +1057,7 @@ Public Class MainWindow
           Dim NewCrew As New clsCrew(NewDivider.Caption, NewDivider.DividerType)
           NewCrew.IsDivider = True
           NewCrew.IsChecked = True
+          AddHandler NewCrew.CheckedChanged, AddressOf HandleCheckedCrew
           NewCrew.CreditType = NewDivider.CrewCategory
           Dim index As Integer = lstCrew.SelectedIndex
           m_CrewCollection.RemoveAt(index)
@@ -1288,6 +1293,7 @@ Public Class MainWindow
     Try
       m_CastCollection.Clear()
       m_CrewCollection.Clear()
+      NumPuppeteers = 0
       txtNotes.Text = String.Empty
       txtTitle.Text = String.Empty
     Catch ex As Exception

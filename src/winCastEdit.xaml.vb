@@ -100,7 +100,7 @@ Class winCastEdit
         .LastName = txtLastName.Text
         .CreditedName = txtCreditedAS.Text
         ' Val reads only the leading number, so blank or non-numeric text becomes 0; CInt then
-        ' rounds, e.g. "1957.6" gives 1958.
+        ' rounds, e.g. "19.6" gives 20. The box takes four characters, so CInt cannot overflow.
         .BirthYear = CInt(Val(txtBirthYear.Text))
         ' Kept in step with BirthYear, so an unknown year is stored as "0", which the list check
         ' in the Loaded handler looks for.

@@ -94,8 +94,8 @@ Public Class winDivider
             ' End dividers take no caption, so the box is emptied and locked.
             If Not Me.m_IsCast Then Me.dpCategory.Visibility = Visibility.Visible
             Me.m_DividerType = clsCommon.eItemType.EndDivider
-            Me.btnOk.IsEnabled = True
             Me.txtCaption.Text = String.Empty
+            Me.btnOk.IsEnabled = True
             Me.txtCaption.IsEnabled = False
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -141,8 +141,8 @@ Public Class winDivider
             ' Cast lists never show the category; the Group and End handlers make it visible only
             ' for crew lists.
             If Me.m_IsCast Then Me.dpCategory.Visibility = Visibility.Collapsed
-            ' Group is the default choice each time the window opens.
-            Me.rbGroup.IsChecked = True
+            ' Group is the default choice when the caller has set no type.
+            If Me.m_DividerType = clsCommon.eItemType.None Then Me.rbGroup.IsChecked = True
             Me.txtCaption.Focus()
         Catch ex As Exception
             clsError.ShowError(ex)

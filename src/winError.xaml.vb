@@ -46,8 +46,8 @@ Public Class winError
         Try
             Dim recipient = "errorreports@mailhost.example"
             Dim subject = $"Error in {Me.txtProgram.Text}"
-            ' %0D%0A is the URL-encoded line break for a mailto body.
-            Dim body = $"{Me.txtProgram.Text} ver. {Me.txtVersion.Text}%0D%0ATime: {Me.txtTime.Text}%0D%0AOS: {Me.txtOS.Text}%0D%0A%0D%0A{Me.txtError.Text.Replace(ControlChars.CrLf, "%0D%0A")}"
+            ' %0D%0A is the URL-encoded line break for a mailto body; the error text keeps only LFs.
+            Dim body = $"{Me.txtProgram.Text} ver. {Me.txtVersion.Text}%0D%0ATime: {Me.txtTime.Text}%0D%0AOS: {Me.txtOS.Text}%0D%0A%0D%0A{Uri.EscapeDataString(Me.txtError.Text.Replace(ControlChars.Lf, ControlChars.CrLf))}"
             System.Diagnostics.Process.Start($"mailto:{recipient}?subject={subject}&body={body}")
         Catch ex As Exception
             MessageBox.Show("Unable to create email")

@@ -164,15 +164,15 @@ Public Class winCrewEdit
                 .MiddleName = txtMiddleName.Text
                 .LastName = txtLastName.Text
                 .CreditedName = txtCreditedAS.Text
-                ' Val reads leading digits only, so "1965abc" gives 1965, and empty or non-numeric
+                ' Val reads leading digits only, so "19ab" gives 19, and empty or non-numeric
                 ' text gives 0.
                 .BirthYear = CInt(Val(txtBirthYear.Text))
                 ' This is kept in step with BirthYear so that "0" marks an unknown year on the
                 ' next load.
                 .BirthYearString = .BirthYear.ToString
                 ' The items are ComboBoxItems and no SelectedValuePath is set, so SelectedValue is
-                ' the item itself.
-                .CreditType = CStr(DirectCast(cbCreditType.SelectedValue, ComboBoxItem).Content)
+                ' the item itself. An unknown stored type leaves no selection, and it is kept.
+                If cbCreditType.SelectedValue IsNot Nothing Then .CreditType = CStr(DirectCast(cbCreditType.SelectedValue, ComboBoxItem).Content)
                 ' An editable box holds free text, while a fixed box holds one of the listed
                 ' strings.
                 If cbCreditSubtype.IsEditable Then

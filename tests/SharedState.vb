@@ -23,7 +23,5 @@ Public MustInherit Class SharedState
         Dim Server As New ProxyServer(Folder, 0)
         Server.Start()
         Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", Server.Port)
-        ' clsUpdate leaves each response open, and so holds a connection, for every check.
-        Net.ServicePointManager.DefaultConnectionLimit = 10
     End Sub
 End Class

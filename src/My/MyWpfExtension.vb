@@ -91,8 +91,13 @@ Namespace My
                     ' The type is recorded before the constructor runs, so that re-entry from the
                     ' constructor is caught above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    ' The New constraint requires a parameterless constructor.
-                    Return New T()
+                    ' The New constraint requires a parameterless constructor. The type is removed
+                    ' again afterwards, so that a dropped window can be built anew.
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
