@@ -178,7 +178,8 @@ Public Class MainWindow
         For Each crew As clsCrew In lstCrew.SelectedItems
           indexes.Add(m_CrewCollection.IndexOf(crew))
         Next
-        ' Sorted, as selection order is click order, then walked from the last index back to the first.
+        ' Sorted, as selection order is click order, then walked from the last index back to the
+        ' first.
         indexes.Sort()
         For i As Integer = indexes.Count - 1 To 0 Step -1
           Dim index As Integer = indexes(i)
