@@ -29,9 +29,9 @@ Public Class winDivider
         Set
             Try
                 ' Matches by displayed text; with no match the current selection stays as it is.
-                For lv = 0 To Me.cbCategory.Items.Count() - 1
-                    If DirectCast(Me.cbCategory.Items(lv), Controls.ComboBoxItem).Content.ToString = Value Then
-                        Me.cbCategory.SelectedIndex = lv
+                For i = 0 To Me.cbCategory.Items.Count() - 1
+                    If DirectCast(Me.cbCategory.Items(i), Controls.ComboBoxItem).Content.ToString = Value Then
+                        Me.cbCategory.SelectedIndex = i
                         Exit For
                     End If
                 Next

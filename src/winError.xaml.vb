@@ -34,9 +34,9 @@ Public Class winError
 
         Dim sb = New Text.StringBuilder
         sb.Append(Lines(0))
-        For Each kLine In Lines
-            If kLine.Contains(".vb:") Then
-                sb.Append(kLine)
+        For Each Line In Lines
+            If Line.Contains(".vb:") Then
+                sb.Append(Line)
             End If
         Next
         Return sb.ToString

@@ -62,14 +62,14 @@ Public Class winCrewEdit
     ''' subtypes.
     ''' </summary>
     Private Function AddItem(ByVal Name As String, ByVal Content As String()) As ComboBoxItem
-        Dim i_itmptr As ComboBoxItem = New ComboBoxItem
+        Dim Item As New ComboBoxItem
         Try
-            i_itmptr.Content = Name
-            i_itmptr.Tag = Content
+            Item.Content = Name
+            Item.Tag = Content
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
-        Return i_itmptr
+        Return Item
     End Function
 
     Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles btnCancel.Click
@@ -105,22 +105,22 @@ Public Class winCrewEdit
 
     Private Sub cbCreditType_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cbCreditType.SelectionChanged
         Try
-            Dim e_cbiItemPtr As ComboBoxItem
-            Dim i_CurItem As Integer
-            Dim colSubtypes() As String
+            Dim TypeItem As ComboBoxItem
+            Dim i As Integer
+            Dim Subtypes() As String
             cbCreditSubtype.Items.Clear()
-            e_cbiItemPtr = DirectCast(cbCreditType.SelectedItem, ComboBoxItem)
-            If e_cbiItemPtr IsNot Nothing Then
-                If e_cbiItemPtr.Tag IsNot Nothing Then
-                    colSubtypes = DirectCast(e_cbiItemPtr.Tag, String())
-                    For i_CurItem = 0 To colSubtypes.Length - 1
-                        cbCreditSubtype.Items.Add(colSubtypes(i_CurItem))
+            TypeItem = DirectCast(cbCreditType.SelectedItem, ComboBoxItem)
+            If TypeItem IsNot Nothing Then
+                If TypeItem.Tag IsNot Nothing Then
+                    Subtypes = DirectCast(TypeItem.Tag, String())
+                    For i = 0 To Subtypes.Length - 1
+                        cbCreditSubtype.Items.Add(Subtypes(i))
                     Next
                     cbCreditSubtype.SelectedIndex = 0
                 End If
             End If
             ' The subtype box is usable only for a type that has a subtype list.
-            cbCreditSubtype.IsEnabled = If(e_cbiItemPtr Is Nothing, False, e_cbiItemPtr.Tag IsNot Nothing)
+            cbCreditSubtype.IsEnabled = If(TypeItem Is Nothing, False, TypeItem.Tag IsNot Nothing)
             e.Handled = True
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -190,13 +190,11 @@ Public Class winCrewEdit
     Private Sub winCrewEdit_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
 
-            Dim i_copyObject As clsCrew
-            Dim e_BirthYears As List(Of String)
+            Dim BirthYears As List(Of String)
             ' This must run before the fields are filled. Selecting index 0 fills Direction's
             ' subtypes, which stay the default when CreditType is empty.
             Initialize_cbCreditType()
-            i_copyObject = m_objCrew
-            With i_copyObject
+            With m_objCrew
                 txtFirstName.Text = .FirstName
                 txtMiddleName.Text = .MiddleName
                 txtLastName.Text = .LastName
@@ -231,24 +229,24 @@ Public Class winCrewEdit
 
             End Select
             'Load potential birth year list, if possible
-            e_BirthYears = clsCommon.GetBYs(FormatName())
-            If e_BirthYears IsNot Nothing Then
-                Dim i_CurYear As Integer
+            BirthYears = clsCommon.GetBYs(FormatName())
+            If BirthYears IsNot Nothing Then
+                Dim i As Integer
                 ' While suggestions exist, OK stays off until one matches, one is picked, or
                 ' Escape hides the list.
                 btnOK.IsEnabled = False
-                For i_CurYear = 0 To e_BirthYears.Count - 1
-                    Dim CurYear As String = e_BirthYears.Item(i_CurYear)
+                For i = 0 To BirthYears.Count - 1
+                    Dim CurYear As String = BirthYears.Item(i)
                     cboBirthYear.Items.Add(CurYear)
                     If CurYear = txtBirthYear.Text Then
                         ' Setting the index raises cboBirthYear_SelectionChanged, which rewrites
                         ' txtBirthYear.
-                        cboBirthYear.SelectedIndex = i_CurYear
+                        cboBirthYear.SelectedIndex = i
                         btnOK.IsEnabled = True
                     Else
                         ' A stored year of 0 means unknown, so the "?" entry stands for it.
                         If m_objCrew.BirthYearString = "0" AndAlso CurYear.Contains("?") Then
-                            cboBirthYear.SelectedIndex = i_CurYear
+                            cboBirthYear.SelectedIndex = i
                             btnOK.IsEnabled = True
                         End If
                     End If
