@@ -106,7 +106,7 @@ Public Class clsSettings
                 .SetValue(cUseCredited, CStr(UseAsCredited))
                 .SetValue(cAssistedParsing, CStr(AssistedParsing))
                 .SetValue(cAsCreditedIfFixed, CStr(AsCreditedIfFixed))
-                .SetValue(cShortCuts, CStr(ShortCuts))
+                .SetValue(cShortCuts, ShortCuts)
                 .SetValue(cCheckBYs, CStr(CheckBYs))
                 ' This is saved back as a DWord percentage, so 0.8 becomes 80.
                 .SetValue(cOpacity, Opacity * 100, RegistryValueKind.DWord)

@@ -574,12 +574,10 @@ Public Class MainWindow
       ' count stay valid. No backup is written for a sort.
       m_CastCollection.Clear()
       For i As Integer = 0 To cl.Count - 1
-        Dim Cast As clsCast = cl(i)
-        m_CastCollection.Add(Cast)
+        m_CastCollection.Add(cl(i))
       Next
       For i As Integer = 0 To sl.Count - 1
-        Dim Cast As clsCast = sl.Values(i)
-        m_CastCollection.Add(Cast)
+        m_CastCollection.Add(sl.Values(i))
       Next
       sl.Clear()
       cl.Clear()
@@ -627,12 +625,10 @@ Public Class MainWindow
       End If
       m_CastCollection.Clear()
       For i As Integer = 0 To cl.Count - 1
-        Dim Cast As clsCast = cl(i)
-        m_CastCollection.Add(Cast)
+        m_CastCollection.Add(cl(i))
       Next
       For i As Integer = 0 To sl.Count - 1
-        Dim Cast As clsCast = sl.Values(i)
-        m_CastCollection.Add(Cast)
+        m_CastCollection.Add(sl.Values(i))
       Next
       sl.Clear()
       cl.Clear()
@@ -681,12 +677,10 @@ Public Class MainWindow
       End If
       m_CrewCollection.Clear()
       For i As Integer = 0 To cl.Count - 1
-        Dim Crew As clsCrew = cl(i)
-        m_CrewCollection.Add(Crew)
+        m_CrewCollection.Add(cl(i))
       Next
       For i As Integer = 0 To sl.Count - 1
-        Dim Crew As clsCrew = sl.Values(i)
-        m_CrewCollection.Add(Crew)
+        m_CrewCollection.Add(sl.Values(i))
       Next
       sl.Clear()
       cl.Clear()
@@ -733,12 +727,10 @@ Public Class MainWindow
       End If
       m_CrewCollection.Clear()
       For i As Integer = 0 To cl.Count - 1
-        Dim Crew As clsCrew = cl(i)
-        m_CrewCollection.Add(Crew)
+        m_CrewCollection.Add(cl(i))
       Next
       For i As Integer = 0 To sl.Count - 1
-        Dim Crew As clsCrew = sl.Values(i)
-        m_CrewCollection.Add(Crew)
+        m_CrewCollection.Add(sl.Values(i))
       Next
       sl.Clear()
       cl.Clear()
@@ -1665,8 +1657,7 @@ Public Class MainWindow
             Cast = New clsCast(FirstName, MiddleName, lastName, CreditedAs, _
                 Role, BirthYear, Voice, Uncredited, Puppet)
             If Not .Attributes("IsChecked") Is Nothing Then
-              Dim IsChecked As Boolean = CBool(.Attributes("IsChecked").Value)
-              Cast.IsChecked = IsChecked
+              Cast.IsChecked = CBool(.Attributes("IsChecked").Value)
             End If
           End With
         Else
@@ -1681,8 +1672,7 @@ Public Class MainWindow
               Cast = New clsCast(String.Empty, clsCommon.eItemType.EndDivider)
           End Select
           If Not Person.Attributes("IsChecked") Is Nothing Then
-            Dim IsChecked As Boolean = CBool(Person.Attributes("IsChecked").Value)
-            Cast.IsChecked = IsChecked
+            Cast.IsChecked = CBool(Person.Attributes("IsChecked").Value)
           End If
           Cast.IsDivider = True
         End If
@@ -1719,8 +1709,7 @@ Public Class MainWindow
             Crew = New clsCrew(FirstName, MiddleName, lastName, CreditedAs, _
                  BirthYear, CreditType, CreditSubtype, CustomRole)
             If Not .Attributes("IsChecked") Is Nothing Then
-              Dim IsChecked As Boolean = CBool(.Attributes("IsChecked").Value)
-              Crew.IsChecked = IsChecked
+              Crew.IsChecked = CBool(.Attributes("IsChecked").Value)
             End If
             AddCrew(Crew, -1)
           End With
@@ -1740,8 +1729,7 @@ Public Class MainWindow
           End Select
           Crew.IsDivider = True
           If Not Person.Attributes("IsChecked") Is Nothing Then
-            Dim IsChecked As Boolean = CBool(Person.Attributes("IsChecked").Value)
-            Crew.IsChecked = IsChecked
+            Crew.IsChecked = CBool(Person.Attributes("IsChecked").Value)
           End If
           AddCrew(Crew, -1)
         End If

@@ -35,7 +35,7 @@ Public Class winShortCut
 
     Private Sub winShortCut_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
-            For i As Integer = 0 To Math.Min(clsSettings.ShortCuts.Length, 6) - 1
+            For i As Integer = 0 To Math.Min(clsSettings.ShortCuts.Length, Boxes.Length) - 1
                 Boxes(i).Text = clsSettings.ShortCuts.Substring(i, 1)
             Next
             btnOK.IsEnabled = Boxes.All(Function(b) b.Text.Length = 1)
